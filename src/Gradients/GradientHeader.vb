@@ -2,7 +2,7 @@ Imports System.Drawing.Drawing2D
 
 Namespace Gradients
 Friend Class GradientHeader
-    Inherits GradientControlBase
+    Inherits Theming.ThemeControlBase
     Protected Overrides Sub ColorHook()
 
     End Sub

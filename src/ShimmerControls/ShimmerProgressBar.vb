@@ -7,7 +7,7 @@ Namespace ShimmerControls
     ''' change repaints the bar.
     ''' </summary>
     Friend Class ShimmerProgressBar
-        Inherits B8KkjJAKjYRc4bByvk.ThemeControlBase
+        Inherits Theming.ThemeControlBase
 
 #Region " Variables "
 
@@ -21,6 +21,13 @@ Namespace ShimmerControls
         Dim ShinePosition As Integer
 
 #End Region
+
+        Sub New()
+            AnimationTimer = New Timer()
+            AnimationTimer.Interval = 30
+            AddHandler AnimationTimer.Tick, AddressOf AnimationTimer_Tick
+            ShinePosition = -50
+        End Sub
 
 #Region " Properties "
 
@@ -125,21 +132,21 @@ Namespace ShimmerControls
             outerRect.Width -= 1
             outerRect.Height -= 1
             Dim outerPath As GraphicsPath = CreateRoundedPath(outerRect, 2.0F, 2.0F, 2.0F, 2.0F)
-            aMnezDnFoJ.FillPath(New SolidBrush(Color.FromArgb(120, 120, 120)), outerPath)
+            G.FillPath(New SolidBrush(Color.FromArgb(120, 120, 120)), outerPath)
 
             Dim leftRect As New Rectangle(2, 2, 10, Height - 5)
             Dim leftBrush As New LinearGradientBrush(leftRect, Color.FromArgb(0, 0, 0, 0), Color.FromArgb(120, 120, 120), LinearGradientMode.Horizontal)
-            aMnezDnFoJ.FillRectangle(leftBrush, leftRect)
+            G.FillRectangle(leftBrush, leftRect)
 
             Dim rightRect As New Rectangle(Width - 12, 2, 10, Height - 5)
             Dim rightBrush As New LinearGradientBrush(rightRect, Color.FromArgb(150, 150, 150), Color.FromArgb(0, 0, 0, 0), LinearGradientMode.Horizontal)
-            aMnezDnFoJ.FillRectangle(rightBrush, rightRect)
+            G.FillRectangle(rightBrush, rightRect)
 
             Dim fillRect As New Rectangle(1, 2, Width - 3, Height - 3)
             ' Fill width scales with the full control width: Value 50 on a 200-px bar gives 100
             ' px. Values over 100 are not clamped here.
             fillRect.Width = CInt(Value * 1.0F / 100.0F * Width)
-            aMnezDnFoJ.FillRectangle(New SolidBrush(Color.FromArgb(0, 0, 0)), fillRect)
+            G.FillRectangle(New SolidBrush(Color.FromArgb(0, 0, 0)), fillRect)
 
             Dim leftShadowRect As New Rectangle(1, 2, 15, Height - 3)
             Dim leftShadowBrush As New LinearGradientBrush(leftShadowRect, Color.Black, Color.Black, LinearGradientMode.Horizontal)
@@ -148,7 +155,7 @@ Namespace ShimmerControls
             leftBlend.Positions = New Single() {0.0F, 0.2F, 1.0F}
             leftShadowBrush.InterpolationColors = leftBlend
             leftShadowRect.X -= 1
-            aMnezDnFoJ.FillRectangle(leftShadowBrush, leftShadowRect)
+            G.FillRectangle(leftShadowBrush, leftShadowRect)
 
             Dim edgeRect As New Rectangle(Width - 3, 2, 15, Height - 3)
             ' Places the 15-px edge shadow so it ends just past the fill edge: Value 50, Width 200
@@ -159,19 +166,19 @@ Namespace ShimmerControls
             edgeBlend.Colors = New Color() {Color.Transparent, Color.FromArgb(70, 0, 0, 0), Color.Transparent}
             edgeBlend.Positions = New Single() {0.0F, 0.8F, 1.0F}
             edgeBrush.InterpolationColors = edgeBlend
-            aMnezDnFoJ.FillRectangle(edgeBrush, edgeRect)
+            G.FillRectangle(edgeBrush, edgeRect)
 
             Dim topRect As New Rectangle(1, 1, Width - 1, 6)
             Dim topPath As GraphicsPath = CreateRoundedPath(topRect, 2.0F, 2.0F, 0.0F, 0.0F)
             Dim topBrush As New LinearGradientBrush(topRect, Color.FromArgb(190, 190, 190), Color.FromArgb(150, 150, 150), LinearGradientMode.Vertical)
-            aMnezDnFoJ.FillPath(topBrush, topPath)
-            aMnezDnFoJ.ResetClip()
+            G.FillPath(topBrush, topPath)
+            G.ResetClip()
 
             Dim bottomRect As New Rectangle(1, Height - 8, Width - 1, 6)
             Dim bottomPath As GraphicsPath = CreateRoundedPath(bottomRect, 0.0F, 0.0F, 2.0F, 2.0F)
             Dim bottomBrush As New LinearGradientBrush(bottomRect, Color.Transparent, Color.FromArgb(150, HighlightColor), LinearGradientMode.Vertical)
-            aMnezDnFoJ.FillPath(bottomBrush, bottomPath)
-            aMnezDnFoJ.ResetClip()
+            G.FillPath(bottomBrush, bottomPath)
+            G.ResetClip()
 
             Dim innerRect As Rectangle = ClientRectangle
             innerRect.X += 1
@@ -179,7 +186,7 @@ Namespace ShimmerControls
             innerRect.Width -= 3
             innerRect.Height -= 3
             Dim innerPath As GraphicsPath = CreateRoundedPath(innerRect, 2.0F, 2.0F, 2.0F, 2.0F)
-            aMnezDnFoJ.DrawPath(New Pen(Color.FromArgb(111, 111, 111)), innerPath)
+            G.DrawPath(New Pen(Color.FromArgb(111, 111, 111)), innerPath)
 
             ' The shine is 60 px wide. With the blend below, it is solid only from 30 to 36 px
             ' into the rectangle and fades to transparent on both sides.
@@ -194,16 +201,16 @@ Namespace ShimmerControls
             ' Uses the same width formula as the fill, so the shine is only visible over the
             ' filled part.
             clipRect.Width = CInt(Value * 1.0F / 100.0F * Width)
-            aMnezDnFoJ.SetClip(clipRect)
-            aMnezDnFoJ.FillRectangle(shineBrush, shineRect)
-            aMnezDnFoJ.ResetClip()
+            G.SetClip(clipRect)
+            G.FillRectangle(shineBrush, shineRect)
+            G.ResetClip()
 
             Dim borderRect As Rectangle = ClientRectangle
             borderRect.Width -= 1
             borderRect.Height -= 1
             Dim borderPath As GraphicsPath = CreateRoundedPath(borderRect, 2.0F, 2.0F, 2.0F, 2.0F)
-            aMnezDnFoJ.DrawPath(New Pen(Color.FromArgb(150, 150, 150)), borderPath)
-            a8gOJrv0kG(Color.FromArgb(10, 10, 10), ClientRectangle)
+            G.DrawPath(New Pen(Color.FromArgb(150, 150, 150)), borderPath)
+            DrawCorners(Color.FromArgb(10, 10, 10), ClientRectangle)
         End Sub
 
 #End Region
