@@ -9,20 +9,22 @@ Public Class ControlTests
     Friend Class PointedPanel
         Inherits Theming.ThemedPanel
 
-        Sub Raise(ByVal state As Theming.MouseState)
-            Dim click As New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)
-            Select Case state
-                Case Theming.MouseState.Over
-                    OnMouseEnter(EventArgs.Empty)
-                Case Theming.MouseState.Down
-                    OnMouseDown(click)
-                Case Else
-                    OnMouseLeave(EventArgs.Empty)
-            End Select
+        Private ReadOnly click As New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)
+
+        Sub Enter()
+            OnMouseEnter(EventArgs.Empty)
+        End Sub
+
+        Sub Press()
+            OnMouseDown(click)
         End Sub
 
         Sub Release()
-            OnMouseUp(New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0))
+            OnMouseUp(click)
+        End Sub
+
+        Sub Leave()
+            OnMouseLeave(EventArgs.Empty)
         End Sub
     End Class
 
@@ -79,17 +81,19 @@ Public Class ControlTests
     Public Sub ToggleBoxFollowsTheMouse()
         Dim box As New PointedPanel()
         box.SetBounds(0, 0, 120, 16)
-        Dim normal As Integer = Paint(box).GetPixel(8, 4).R
+        ' The red level of a pixel inside the box's gradient: lighter while hovered.
+        Dim shade As Func(Of Integer) = Function() Paint(box).GetPixel(8, 4).R
+        Dim normal As Integer = shade()
 
-        box.Raise(Theming.MouseState.Over)
-        Dim hover As Integer = Paint(box).GetPixel(8, 4).R
+        box.Enter()
+        Dim hover As Integer = shade()
         Assert.True(hover > normal, String.Format("hover {0}, normal {1}", hover, normal))
-        box.Raise(Theming.MouseState.Down)
-        Assert.Equal(normal, CInt(Paint(box).GetPixel(8, 4).R))
+        box.Press()
+        Assert.Equal(normal, shade())
         box.Release()
-        Assert.Equal(hover, CInt(Paint(box).GetPixel(8, 4).R))
-        box.Raise(Theming.MouseState.None)
-        Assert.Equal(normal, CInt(Paint(box).GetPixel(8, 4).R))
+        Assert.Equal(hover, shade())
+        box.Leave()
+        Assert.Equal(normal, shade())
     End Sub
 
     <Fact>
