@@ -28,6 +28,34 @@ Public Class ControlTests
         End Sub
     End Class
 
+    ''' <summary>
+    ''' Keeps the last thread that invalidated the bar, and lets a test recreate its handle.
+    ''' </summary>
+    Friend Class WatchedBar
+        Inherits ReactorControls.ReactorProgressBar
+
+        Public Painter As Threading.Thread
+
+        Protected Overrides Sub OnInvalidated(ByVal e As InvalidateEventArgs)
+            MyBase.OnInvalidated(e)
+            Painter = Threading.Thread.CurrentThread
+        End Sub
+
+        Function AnimationThread() As Threading.Thread
+            Painter = Nothing
+            Dim watch As Stopwatch = Stopwatch.StartNew()
+            While (Painter Is Nothing OrElse Painter Is Threading.Thread.CurrentThread) AndAlso watch.ElapsedMilliseconds < 3000
+                Painter = Nothing
+                Threading.Thread.Sleep(10)
+            End While
+            Return Painter
+        End Function
+
+        Sub Recreate()
+            RecreateHandle()
+        End Sub
+    End Class
+
     Private Shared Function Paint(ByVal control As Control) As Bitmap
         Dim bitmap As New Bitmap(control.Width, control.Height)
         control.DrawToBitmap(bitmap, New Rectangle(0, 0, control.Width, control.Height))
@@ -146,7 +174,8 @@ Public Class ControlTests
 
     <Fact>
     Public Sub StripedBarFillsItsShareOfTheWidth()
-        Dim bar As New ReactorControls.ReactorProgressBar()
+        Dim bar As New WatchedBar()
+        bar.CreateControl()
         bar.SetBounds(0, 0, 200, 20)
         bar.Value = 50
         Dim image As Bitmap = Paint(bar)
@@ -155,6 +184,16 @@ Public Class ControlTests
         Assert.InRange(filled.First(), 1, 3)
         Assert.InRange(filled.Last(), 97, 100)
         Assert.Equal(filled.Last() - filled.First() + 1, filled.Count)
+
+        ' One animation thread per handle: it ends when the handle is recreated or the bar disposed.
+        Dim first As Threading.Thread = bar.AnimationThread()
+        Assert.NotNull(first)
+        bar.Recreate()
+        Assert.True(first.Join(1000))
+        Dim second As Threading.Thread = bar.AnimationThread()
+        Assert.NotNull(second)
+        bar.Dispose()
+        Assert.True(second.Join(1000))
     End Sub
 
     <Fact>

@@ -43,5 +43,17 @@ Public Class TimerTests
         Dim stoppedAt As Integer = seen.Count
         Threading.Thread.Sleep(150)
         Assert.Equal(stoppedAt, seen.Count)
+
+        ' A handler that leaves during a tick does not break the tick for the ones after it.
+        Dim leaver As Scheduling.TickScheduler.InvalidateHandler = Nothing
+        leaver = Sub(invalidate)
+                     If seen.Count > stoppedAt Then Scheduling.TickScheduler.Unsubscribe(leaver)
+                 End Sub
+        Scheduling.TickScheduler.Subscribe(leaver)
+        Scheduling.TickScheduler.Subscribe(handler)
+        WaitFor(Function() seen.Count >= stoppedAt + 3)
+        Scheduling.TickScheduler.Unsubscribe(handler)
+        Assert.True(seen.Count >= stoppedAt + 3)
+        Assert.False(Scheduling.TickScheduler.QueueTimer.GetCreated())
     End Sub
 End Class

@@ -26,8 +26,9 @@ Module TickScheduler
         End If
         ' Subscribe and Unsubscribe wait until every handler has run.
         SyncLock subscribers
-            For i As Integer = 0 To subscribers.Count - 1
-                subscribers(i).Invoke(invalidatePending)
+            ' Loops over a copy, so a handler may subscribe or unsubscribe during the tick.
+            For Each subscriber As InvalidateHandler In subscribers.ToArray()
+                subscriber.Invoke(invalidatePending)
             Next
         End SyncLock
         elapsed += Interval

@@ -4,7 +4,7 @@ Namespace Timers
     Class TimerQueueTimer
         Implements IDisposable
 
-        <DllImport("kernel32.dll", EntryPoint:="CreateTimerQueueTimer")>
+        <DllImport("kernel32.dll", EntryPoint:="CreateTimerQueueTimer", SetLastError:=True)>
         Private Shared Function CreateTimerQueueTimer(ByRef phNewTimer As IntPtr, timerQueue As IntPtr, callback As TimerCallback, parameter As IntPtr, dueTime As UInteger, period As UInteger, flags As UInteger) As Boolean
         End Function
 

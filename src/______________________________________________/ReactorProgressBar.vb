@@ -10,6 +10,7 @@ Public Class ReactorProgressBar
     Private SleepDuration As Integer
     Private _MaxValue As Integer
     Private _ProgressValue As Integer
+    Private AnimationThread As Thread
 #End Region
 
     Public Sub New()
@@ -37,11 +38,6 @@ Public Class ReactorProgressBar
 
     Public Property Value() As Integer
         Get
-            ' Reports 1 for an empty bar, but painting reads the stored field, so the fill still
-            ' draws empty.
-            If _ProgressValue = 0 Then
-                Return 1
-            End If
             Return _ProgressValue
         End Get
         Set
@@ -64,12 +60,14 @@ Public Class ReactorProgressBar
         MyBase.CreateHandle()
         Dim thAnimate As New Thread(New ThreadStart(AddressOf Animate))
         thAnimate.IsBackground = True
+        AnimationThread = thAnimate
         thAnimate.Start()
     End Sub
 
     Public Sub Animate()
         Dim direct As Boolean
-        While True
+        ' Runs until the handle is destroyed or a newer handle has started its own thread.
+        While IsHandleCreated AndAlso AnimationThread Is Thread.CurrentThread
             ' The offset climbs one pixel per tick until it passes Width, then restarts at 0.
             direct = StaticWidth <= Width
             If direct Then
