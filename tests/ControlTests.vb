@@ -42,12 +42,9 @@ Public Class ControlTests
         End Sub
 
         Function AnimationThread() As Threading.Thread
+            Dim caller As Threading.Thread = Threading.Thread.CurrentThread
             Painter = Nothing
-            Dim watch As Stopwatch = Stopwatch.StartNew()
-            While (Painter Is Nothing OrElse Painter Is Threading.Thread.CurrentThread) AndAlso watch.ElapsedMilliseconds < 3000
-                Painter = Nothing
-                Threading.Thread.Sleep(10)
-            End While
+            TimerTests.WaitFor(Function() Painter IsNot Nothing AndAlso Painter IsNot caller)
             Return Painter
         End Function
 

@@ -1,5 +1,5 @@
 Public Class TimerTests
-    Private Shared Sub WaitFor(ByVal done As Func(Of Boolean))
+    Friend Shared Sub WaitFor(ByVal done As Func(Of Boolean))
         Dim watch As Stopwatch = Stopwatch.StartNew()
         While Not done() AndAlso watch.ElapsedMilliseconds < 3000
             Threading.Thread.Sleep(10)
