@@ -28,11 +28,11 @@ Class ExampleForm
         shimmer.Value = 70
         shimmer.IsAnimating = True
 
-        Dim striped As New 曲尼德莢維室幣巴酒羅美本四負性嗯另月斯府氨還瓜戲里特斯姐然貝毛拉爾伴件貝賃體爾阿合普小羅盟慌.ReactorProgressBar()
+        Dim striped As New ReactorControls.ReactorProgressBar()
         striped.SetBounds(10, 105, 400, 20)
         striped.Value = 60
 
-        Dim tabs As New 曲尼德莢維室幣巴酒羅美本四負性嗯另月斯府氨還瓜戲里特斯姐然貝毛拉爾伴件貝賃體爾阿合普小羅盟慌.ReactorTabControl()
+        Dim tabs As New ReactorControls.ReactorTabControl()
         tabs.SetBounds(10, 135, 400, 155)
         tabs.TabPages.Add("First")
         tabs.TabPages.Add("Second")

@@ -1,7 +1,7 @@
 Imports System.Drawing.Drawing2D
 Imports System.Threading
 
-Namespace 曲尼德莢維室幣巴酒羅美本四負性嗯另月斯府氨還瓜戲里特斯姐然貝毛拉爾伴件貝賃體爾阿合普小羅盟慌
+Namespace ReactorControls
 Public Class ReactorProgressBar
     Inherits Control
 

@@ -1,4 +1,4 @@
-Namespace 曲尼德莢維室幣巴酒羅美本四負性嗯另月斯府氨還瓜戲里特斯姐然貝毛拉爾伴件貝賃體爾阿合普小羅盟慌
+Namespace ReactorControls
 Partial Public Class ReactorTabControl
     ''' <summary>
     ''' Fixed 80x20 tabs, so each tab and its caption fit inside the 25-px header bar that OnPaint draws.
