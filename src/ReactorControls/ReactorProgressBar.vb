@@ -29,8 +29,7 @@ Public Class ReactorProgressBar
         Set
             ' Lowering Maximum below the current value pulls the value down so it never exceeds
             ' the maximum.
-            Dim InvalidMax = value < _ProgressValue
-            If InvalidMax Then _ProgressValue = value
+            If value < _ProgressValue Then _ProgressValue = value
             _MaxValue = value
             Invalidate()
         End Set
@@ -58,19 +57,16 @@ Public Class ReactorProgressBar
 
     Protected Overrides Sub CreateHandle()
         MyBase.CreateHandle()
-        Dim thAnimate As New Thread(New ThreadStart(AddressOf Animate))
-        thAnimate.IsBackground = True
-        AnimationThread = thAnimate
-        thAnimate.Start()
+        AnimationThread = New Thread(AddressOf Animate)
+        AnimationThread.IsBackground = True
+        AnimationThread.Start()
     End Sub
 
     Public Sub Animate()
-        Dim direct As Boolean
         ' Runs until the handle is destroyed or a newer handle has started its own thread.
         While IsHandleCreated AndAlso AnimationThread Is Thread.CurrentThread
             ' The offset climbs one pixel per tick until it passes Width, then restarts at 0.
-            direct = StaticWidth <= Width
-            If direct Then
+            If StaticWidth <= Width Then
                 StaticWidth += 1
             Else
                 StaticWidth = 0

@@ -84,11 +84,7 @@ Partial Public Class ReactorTabControl
 
         For i As Integer = 0 To TabCount - 1
             TabRect = GetTabRect(i)
-            If (i And 1) <> 0 Then
-                SelBarBrush.Color = Color.Transparent
-            Else
-                SelBarBrush.Color = Color.Transparent
-            End If
+            SelBarBrush.Color = Color.Transparent
             g.FillRectangle(SelBarBrush, TabRect)
 
             If i = SelectedIndex Then

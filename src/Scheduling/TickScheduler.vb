@@ -35,8 +35,7 @@ Module TickScheduler
     End Sub
 
     Private Sub RefreshTimer()
-        Dim noSubscribers As Boolean = subscribers.Count = 0
-        If noSubscribers Then
+        If subscribers.Count = 0 Then
             QueueTimer.Stop()
         Else
             ' Ignored while the timer exists; Interval changes apply only after a restart.

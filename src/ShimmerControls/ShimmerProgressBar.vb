@@ -145,7 +145,7 @@ Namespace ShimmerControls
             Dim fillRect As New Rectangle(1, 2, Width - 3, Height - 3)
             ' Fill width scales with the full control width: Value 50 on a 200-px bar gives 100
             ' px. Values over 100 are not clamped here.
-            fillRect.Width = CInt(Value * 1.0F / 100.0F * Width)
+            fillRect.Width = CInt(Value / 100.0F * Width)
             G.FillRectangle(New SolidBrush(Color.FromArgb(0, 0, 0)), fillRect)
 
             Dim leftShadowRect As New Rectangle(1, 2, 15, Height - 3)
@@ -160,7 +160,7 @@ Namespace ShimmerControls
             Dim edgeRect As New Rectangle(Width - 3, 2, 15, Height - 3)
             ' Places the 15-px edge shadow so it ends just past the fill edge: Value 50, Width 200
             ' gives X = 86, covering 86 to 101.
-            edgeRect.X = CInt(Value * 1.0F / 100.0F * Width - 14.0F)
+            edgeRect.X = CInt(Value / 100.0F * Width - 14.0F)
             Dim edgeBrush As New LinearGradientBrush(edgeRect, Color.Black, Color.Black, LinearGradientMode.Horizontal)
             Dim edgeBlend As New ColorBlend(3)
             edgeBlend.Colors = New Color() {Color.Transparent, Color.FromArgb(70, 0, 0, 0), Color.Transparent}
@@ -200,7 +200,7 @@ Namespace ShimmerControls
             Dim clipRect As New Rectangle(1, 2, Width - 3, Height - 3)
             ' Uses the same width formula as the fill, so the shine is only visible over the
             ' filled part.
-            clipRect.Width = CInt(Value * 1.0F / 100.0F * Width)
+            clipRect.Width = CInt(Value / 100.0F * Width)
             G.SetClip(clipRect)
             G.FillRectangle(shineBrush, shineRect)
             G.ResetClip()

@@ -101,13 +101,8 @@ Friend Class ThemedPanel
 #End Region
 
     Public Sub ToggleActive()
-        Dim current As Boolean = IsActive
-        If Not current Then
-            ' Goes through the property so the control repaints.
-            IsActive = True
-        Else
-            IsActive = False
-        End If
+        ' Goes through the property so the control repaints.
+        IsActive = Not IsActive
     End Sub
 End Class
 End Namespace
