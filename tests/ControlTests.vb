@@ -7,21 +7,21 @@ Public Class ControlTests
     Friend Class PointedPanel
         Inherits Theming.ThemedPanel
 
-        Private ReadOnly click As New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)
+        Private ReadOnly leftButton As New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)
 
-        Sub Enter()
+        Sub PointerEnter()
             OnMouseEnter(EventArgs.Empty)
         End Sub
 
         Sub Press()
-            OnMouseDown(click)
+            OnMouseDown(leftButton)
         End Sub
 
         Sub Release()
-            OnMouseUp(click)
+            OnMouseUp(leftButton)
         End Sub
 
-        Sub Leave()
+        Sub PointerLeave()
             OnMouseLeave(EventArgs.Empty)
         End Sub
     End Class
@@ -108,14 +108,14 @@ Public Class ControlTests
         Dim shade As Func(Of Integer) = Function() Paint(box).GetPixel(8, 4).R
         Dim normal As Integer = shade()
 
-        box.Enter()
+        box.PointerEnter()
         Dim hover As Integer = shade()
         Assert.True(hover > normal, String.Format("hover {0}, normal {1}", hover, normal))
         box.Press()
         Assert.Equal(normal, shade())
         box.Release()
         Assert.Equal(hover, shade())
-        box.Leave()
+        box.PointerLeave()
         Assert.Equal(normal, shade())
     End Sub
 
