@@ -6,7 +6,7 @@ Public Class ReactorProgressBar
     Inherits Control
 
 #Region "New Properties"
-    Private StaticWidth As Integer
+    Private StripeOffset As Integer
     Private SleepDuration As Integer
     Private _MaxValue As Integer
     Private _ProgressValue As Integer
@@ -14,7 +14,7 @@ Public Class ReactorProgressBar
 #End Region
 
     Public Sub New()
-        StaticWidth = 0
+        StripeOffset = 0
         SleepDuration = 50
         _MaxValue = 100
         _ProgressValue = 0
@@ -66,10 +66,10 @@ Public Class ReactorProgressBar
         ' Runs until the handle is destroyed or a newer handle has started its own thread.
         While IsHandleCreated AndAlso AnimationThread Is Thread.CurrentThread
             ' The offset climbs one pixel per tick until it passes Width, then restarts at 0.
-            If StaticWidth <= Width Then
-                StaticWidth += 1
+            If StripeOffset <= Width Then
+                StripeOffset += 1
             Else
-                StaticWidth = 0
+                StripeOffset = 0
             End If
 
             Invalidate()
@@ -95,8 +95,8 @@ Public Class ReactorProgressBar
             Dim cBrush As HatchBrush =
                     New HatchBrush(HatchStyle.WideUpwardDiagonal, Color.FromArgb(175, 219, 78, 0),
                                    Color.FromArgb(175, 229, 98, 0))
-            ' Moving the hatch origin by StaticWidth each frame makes the stripes slide.
-            G.RenderingOrigin = New Point(StaticWidth, 0)
+            ' Moving the hatch origin by StripeOffset each frame makes the stripes slide.
+            G.RenderingOrigin = New Point(StripeOffset, 0)
             G.FillRectangle(cBrush, New Rectangle(1, 1, D - 2, Height - 2))
             Rect = New Rectangle(1, 1, D - 2, CInt(Height / 2 - 1))
             Dim bTop As LinearGradientBrush = New LinearGradientBrush(Rect, Color.FromArgb(80, Color.White),

@@ -5,7 +5,7 @@ Partial Public Class ReactorTabControl
     Inherits TabControl
 
     Private MyBrush As LinearGradientBrush
-    Private MyBrush2 As LinearGradientBrush
+    Private BarBrush As LinearGradientBrush
     Private _bordercolor As Color
     Private _textcolor As Color
 
@@ -62,7 +62,7 @@ Partial Public Class ReactorTabControl
         Dim p As Pen
         Dim sf As StringFormat
         Dim SelGrad As LinearGradientBrush
-        Dim NormGrad As LinearGradientBrush
+        Dim SheenGrad As LinearGradientBrush
         Dim t As TabPage
 
         g = e.Graphics
@@ -77,9 +77,9 @@ Partial Public Class ReactorTabControl
         HeaderGrad = New LinearGradientBrush(TextRect, Color.FromArgb(50, Color.White), Color.FromArgb(25, Color.White), 90.0F)
         ' Drawing is layered in call order, so each later call paints over the earlier ones.
         g.Clear(Color.FromArgb(32, 32, 32))
-        MyBrush2 = New LinearGradientBrush(SelBarRect, Color.FromArgb(10, 10, 10), Color.FromArgb(50, 50, 50), 90.0F)
+        BarBrush = New LinearGradientBrush(SelBarRect, Color.FromArgb(10, 10, 10), Color.FromArgb(50, 50, 50), 90.0F)
         g.DrawRectangle(New Pen(New SolidBrush(Color.FromArgb(28, 28, 28))), New Rectangle(1, 1, Width - 3, Height - 3))
-        g.FillRectangle(MyBrush2, BarRect)
+        g.FillRectangle(BarBrush, BarRect)
         g.FillRectangle(HeaderGrad, TextRect)
 
         For i As Integer = 0 To TabCount - 1
@@ -92,10 +92,10 @@ Partial Public Class ReactorTabControl
                 ' The selected fill is inset 3 px at the top and left. For example, a tab at (2,2)
                 ' sized 80x20 gets a 72x14 fill at (5,5).
                 SelGrad = New LinearGradientBrush(New Rectangle(TabRect.Location.X + 3, TabRect.Location.Y + 3, TabRect.Width - 8, TabRect.Height - 6), Color.FromArgb(175, 219, 78, 0), Color.FromArgb(175, 229, 98, 0), 90.0F)
-                NormGrad = New LinearGradientBrush(New Rectangle(TabRect.Location.X + 3, TabRect.Location.Y + 3, TabRect.Width - 8, CInt(TabRect.Height / 2 - 5)), Color.FromArgb(80, Color.White), Color.FromArgb(20, Color.White), 90.0F)
+                SheenGrad = New LinearGradientBrush(New Rectangle(TabRect.Location.X + 3, TabRect.Location.Y + 3, TabRect.Width - 8, CInt(TabRect.Height / 2 - 5)), Color.FromArgb(80, Color.White), Color.FromArgb(20, Color.White), 90.0F)
                 g.FillRectangle(SelGrad, New Rectangle(TabRect.Location.X + 3, TabRect.Location.Y + 3, TabRect.Width - 8, TabRect.Height - 6))
                 ' The sheen covers roughly the top half, so a 20 px tab gets 20 / 2 - 4 = 6 rows.
-                g.FillRectangle(NormGrad, New Rectangle(TabRect.Location.X + 3, TabRect.Location.Y + 3, TabRect.Width - 8, CInt(TabRect.Height / 2 - 4)))
+                g.FillRectangle(SheenGrad, New Rectangle(TabRect.Location.X + 3, TabRect.Location.Y + 3, TabRect.Width - 8, CInt(TabRect.Height / 2 - 4)))
                 g.DrawRectangle(New Pen(New SolidBrush(Color.FromArgb(10, 10, 10))), New Rectangle(TabRect.Location.X + 3, TabRect.Location.Y + 3, TabRect.Width - 8, TabRect.Height - 6))
                 g.DrawRectangle(New Pen(New SolidBrush(Color.FromArgb(100, 230, 90, 0))), New Rectangle(TabRect.Location.X + 4, TabRect.Location.Y + 4, TabRect.Width - 10, TabRect.Height - 8))
             Else
